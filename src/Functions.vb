@@ -160,4 +160,41 @@ Friend Class Functions
         End Try
     End Sub
 
+    '计算上级科目的值
+    Public Shared Sub ComputeParentKeMuData(ByVal dt As DataTable)
+        Dim dr As DataRow
+        For Each dr In dt.Rows
+            If ConvertData.tostr(dr("是否末级"), True).ToLower() = CBool(False).ToString().ToLower() Then
+                Dim strKeMuCode As String = ConvertData.tostr(dr("科目编码"), True)
+                ' A parent code is a prefix of its descendants' codes; only leaf rows are summed,
+                ' so nested parents are not counted twice. For example, parent 1002 sums leaves
+                ' 100201 and 100202.
+                Dim where As String = "科目编码 like '" + strKeMuCode + "%' and 是否末级=1"
+                ' Every amount column (期初, 借方, 贷方, 余额, whichever the report has) is summed.
+                For Each col As DataColumn In dt.Columns
+                    If col.DataType Is GetType(Double) Then dr(col) = ConvertData.todbl(dt.Compute("sum(" + col.ColumnName + ")", where))
+                Next
+            End If
+        Next
+    End Sub
+
+    '打印预览/导出数据
+    Public Shared Sub PrintOrExport(ByVal frm As Form, ByVal dg1 As DataGridView, ByVal bExport As Boolean)
+        If dg1.RowCount = 0 Then
+            Debug.myMsg("没有数据", "提示")
+            Exit Sub
+        End If
+        Try
+            Dim dt As DataTable = CType(dg1.DataSource, DataView).ToTable
+            If bExport Then
+                ExportExcel.DataToExcel.toExcel(dt)
+            Else
+                Dim formName As String = frm.GetType.ToString
+                Print.Preview.Begin(formName, Nothing, dt)
+            End If
+        Catch ex As Exception
+            Debug.myMsg(ex.Message, "提示")
+        End Try
+    End Sub
+
 End Class

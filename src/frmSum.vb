@@ -75,7 +75,7 @@ Friend Class frmSum
 
             ' Must run after every leaf row has been added and before FormatData, so parents are
             ' summed from unrounded leaf values.
-            ComputeParentKeMuData(dt)
+            Functions.ComputeParentKeMuData(dt)
 
             FormatData(dt)
             ' Print, export and double-click all cast DataSource to DataView, so it must stay a
@@ -88,23 +88,6 @@ Friend Class frmSum
         End Try
     End Sub
 
-    '计算上级科目的值
-    Private Sub ComputeParentKeMuData(ByVal dt As DataTable)
-        Dim dr As DataRow
-        For Each dr In dt.Rows
-            If ConvertData.tostr(dr("是否末级"), True).ToLower() = CBool(False).ToString().ToLower() Then
-                Dim strKeMuCode As String = ConvertData.tostr(dr("科目编码"), True)
-                ' A parent code is a prefix of its descendants' codes; only leaf rows are summed,
-                ' so nested parents are not counted twice. For example, parent 1002 sums leaves
-                ' 100201 and 100202.
-                Dim where As String = "科目编码 like '" + strKeMuCode + "%' and 是否末级=1"
-                dr("期初") = ConvertData.todbl(dt.Compute("sum(期初)", where))
-                dr("借方") = ConvertData.todbl(dt.Compute("sum(借方)", where))
-                dr("贷方") = ConvertData.todbl(dt.Compute("sum(贷方)", where))
-                dr("余额") = ConvertData.todbl(dt.Compute("sum(余额)", where))
-            End If
-        Next
-    End Sub
     '数据格式化
     Private Sub FormatData(ByVal dt As DataTable)
         Dim dr As DataRow
@@ -132,29 +115,10 @@ Friend Class frmSum
     Private Sub TS_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles TS.ItemClicked
         Select Case e.ClickedItem.Name
             Case TS.T01_PrintPreview.Name '打印预览
-                If dg1.RowCount = 0 Then
-                    Debug.myMsg("没有数据", "提示")
-                    Exit Sub
-                End If
-                Try
-                    Dim dt As DataTable = CType(dg1.DataSource, DataView).ToTable
-                    Dim formName As String = Me.GetType.ToString
-                    Print.Preview.Begin(formName, Nothing, dt)
-                Catch ex As Exception
-                    Debug.myMsg(ex.Message, "提示")
-                End Try
+                Functions.PrintOrExport(Me, dg1, False)
 
             Case TS.T02_Export.Name '导出数据
-                If dg1.RowCount = 0 Then
-                    Debug.myMsg("没有数据", "提示")
-                    Exit Sub
-                End If
-                Try
-                    Dim dt As DataTable = CType(dg1.DataSource, DataView).ToTable
-                    ExportExcel.DataToExcel.toExcel(dt)
-                Catch ex As Exception
-                    Debug.myMsg(ex.Message, "提示")
-                End Try
+                Functions.PrintOrExport(Me, dg1, True)
 
             Case TS.T13_Filter.Name '查询
                 If frmQuery.ShowDialog = Windows.Forms.DialogResult.OK Then
