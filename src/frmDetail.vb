@@ -16,6 +16,8 @@ Friend Class frmDetail
         Me.dDate1 = dDate1
         Me.dDate2 = dDate2
         frmQuery.txtKeMuCode.Text = cKeMuCode
+        frmQuery.dtpDate1.Value = dDate1
+        frmQuery.dtpDate2.Value = dDate2
     End Sub
 
     Private Sub IniToolStrip()
