@@ -4,7 +4,7 @@ Friend Class Functions
     '可以修改科目期初么?
     Public Shared Function CanChangeBalance(ByVal cKeMuCode As String) As Boolean
         ' Starts as True; only leaf accounts that no voucher uses on either side may change their
-        ' opening balance.
+        ' opening balance, and none where the lookup fails.
         CanChangeBalance = True
         Try
             Dim sqlise As String
@@ -23,6 +23,7 @@ Friend Class Functions
 
             End If
         Catch ex As Exception
+            CanChangeBalance = False
             Debug.myMsg(ex.Message, "提示")
         End Try
     End Function

@@ -149,6 +149,14 @@ Public Class ReportTests
         Next
         Assert.Equal(5000.0, Functions.BeginBalance("100201"))
         frm.Close()
+        ' A lookup that fails refuses too.
+        DataBase.ConnectionString = "Host=localhost;Port=1"
+        Answer(Function(f)
+                   If f.Text <> "提示" Then Return False
+                   f.Close()
+                   Return True
+               End Function)
+        Assert.False(Functions.CanChangeBalance("100203"))
     End Sub
 
     <Fact>
