@@ -7,16 +7,16 @@ Friend Class Functions
         ' opening balance, and none where the lookup fails.
         CanChangeBalance = True
         Try
-            Dim sqlise As String
-            sqlise = "select bEnd from GradeBase where cGradeBaseType='" + Model.Constant.GradeBaseType.A05_科目档案 + "' and cCode='" + Replace(cKeMuCode, "'", "''") + "'"
-            If ConvertData.tostr(DataBase.execCmd(sqlise), True).ToLower <> CBool(True).ToString.ToLower Then
+            Dim sql As String
+            sql = "select bEnd from GradeBase where cGradeBaseType='" + Model.Constant.GradeBaseType.A05_科目档案 + "' and cCode='" + Replace(cKeMuCode, "'", "''") + "'"
+            If ConvertData.tostr(DataBase.execCmd(sql), True).ToLower <> CBool(True).ToString.ToLower Then
                 CanChangeBalance = False
                 Exit Function
             End If
 
             ' Both columns are checked because a transfer voucher names the account in cKeMuCode2.
-            sqlise = "select count(*) from CaiWuOrder where cKeMuCode='" + Replace(cKeMuCode, "'", "''") + "' or cKeMuCode2='" + Replace(cKeMuCode, "'", "''") + "'"
-            If ConvertData.todbl(DataBase.execCmd(sqlise)) <> 0 Then
+            sql = "select count(*) from CaiWuOrder where cKeMuCode='" + Replace(cKeMuCode, "'", "''") + "' or cKeMuCode2='" + Replace(cKeMuCode, "'", "''") + "'"
+            If ConvertData.todbl(DataBase.execCmd(sql)) <> 0 Then
                 '科目/部门/往来单位已被使用,不可修改期初
                 CanChangeBalance = False
                 Exit Function
@@ -31,9 +31,9 @@ Friend Class Functions
     '初始余额/期初余额
     Public Shared Function BeginBalance(ByVal cKeMuCode As String) As Double
         Try
-            Dim sqlise As String
-            sqlise = "select iKeMuBalance from GradeBase where cGradeBaseType='" + Model.Constant.GradeBaseType.A05_科目档案 + "' and cCode='" + Replace(cKeMuCode, "'", "''") + "'"
-            BeginBalance = ConvertData.todbl(DataBase.execCmd(sqlise))
+            Dim sql As String
+            sql = "select iKeMuBalance from GradeBase where cGradeBaseType='" + Model.Constant.GradeBaseType.A05_科目档案 + "' and cCode='" + Replace(cKeMuCode, "'", "''") + "'"
+            BeginBalance = ConvertData.todbl(DataBase.execCmd(sql))
         Catch ex As Exception
             Debug.myMsg(ex.Message, "提示")
         End Try
