@@ -9,7 +9,7 @@ Friend Class Functions
         Try
             Dim sql As String
             sql = "select bEnd from GradeBase where cGradeBaseType='" + Model.Constant.GradeBaseType.A05_科目档案 + "' and cCode='" + Replace(cKeMuCode, "'", "''") + "'"
-            If ConvertData.tostr(DataBase.execCmd(sql), True).ToLower <> CBool(True).ToString.ToLower Then
+            If ConvertData.tostr(DataBase.execCmd(sql), True).ToLower <> True.ToString.ToLower Then
                 CanChangeBalance = False
                 Exit Function
             End If
@@ -165,7 +165,7 @@ Friend Class Functions
     Public Shared Sub ComputeParentKeMuData(ByVal dt As DataTable)
         Dim dr As DataRow
         For Each dr In dt.Rows
-            If ConvertData.tostr(dr("是否末级"), True).ToLower() = CBool(False).ToString().ToLower() Then
+            If ConvertData.tostr(dr("是否末级"), True).ToLower() = False.ToString().ToLower() Then
                 Dim strKeMuCode As String = ConvertData.tostr(dr("科目编码"), True)
                 ' A parent code is a prefix of its descendants' codes; only leaf rows are summed,
                 ' so nested parents are not counted twice. For example, parent 1002 sums leaves

@@ -146,7 +146,7 @@ Friend Class frmSum
             Dim strKeMuCode As String = ConvertData.tostr(dr("科目编码"), True)
             Dim bEnd As String = ConvertData.tostr(dr("是否末级"), True).ToLower
             ' Only leaf accounts have their own entries, so parent rows do not open the ledger.
-            If bEnd = CBool(True).ToString.ToLower Then
+            If bEnd = True.ToString.ToLower Then
                 Dim frm As New frmDetail(strKeMuCode, frmQuery.dDate1, frmQuery.dDate2)
                 frm.ShowDialog()
             End If
