@@ -115,12 +115,12 @@ Friend Class Functions
 
     '贷方合计
     Public Shared Function DF(ByVal cKeMuCode As String, ByVal dEndDate As DateTime) As Double
-        Dim where2 As String = "dDate<" + DataBase.getDate(dEndDate)
-        Return DF(cKeMuCode, where2)
+        Dim wheredate As String = "dDate<" + DataBase.getDate(dEndDate)
+        Return DF(cKeMuCode, wheredate)
     End Function
     Public Shared Function DF(ByVal cKeMuCode As String, ByVal dDate1 As DateTime, ByVal dDate2 As DateTime) As Double
-        Dim where2 As String = "dDate>=" + DataBase.getDate(dDate1) + " and dDate<=" + DataBase.getDate(dDate2)
-        Return DF(cKeMuCode, where2)
+        Dim wheredate As String = "dDate>=" + DataBase.getDate(dDate1) + " and dDate<=" + DataBase.getDate(dDate2)
+        Return DF(cKeMuCode, wheredate)
     End Function
     ''' <summary>
     ''' Credits are payments and other payments, plus transfers whose sending account is cKeMuCode.
