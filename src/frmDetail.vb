@@ -52,22 +52,22 @@ Friend Class frmDetail
             dt.Rows.Add(Nothing, "期初余额", Nothing, Nothing, eb)
 
             Dim sql As String = "select dDate, cVouchType, cKeMuCode, cKeMuCode2, iMoney from CaiWuOrder where (cKeMuCode=@p0 or cKeMuCode2=@p0) and dDate>=@p1 and dDate<=@p2 order by dDate"
-            For Each drv As DataRow In DataBase.getTable(sql, cKeMuCode, dDate1, dDate2).Rows
-                Dim cVouchType As String = ConvertData.tostr(drv("cVouchType"), True)
+            For Each dr As DataRow In DataBase.getTable(sql, cKeMuCode, dDate1, dDate2).Rows
+                Dim cVouchType As String = ConvertData.tostr(dr("cVouchType"), True)
                 Dim dJF As Double = 0, dDF As Double = 0
                 Select Case cVouchType
                     Case Model.Constant.VouchType.A19_收款单, Model.Constant.VouchType.A21_其它收款单
-                        If drv("cKeMuCode") = cKeMuCode Then dJF = drv("iMoney")
+                        If dr("cKeMuCode") = cKeMuCode Then dJF = dr("iMoney")
                     Case Model.Constant.VouchType.A20_付款单, Model.Constant.VouchType.A22_其它付款单
-                        If drv("cKeMuCode") = cKeMuCode Then dDF = drv("iMoney")
+                        If dr("cKeMuCode") = cKeMuCode Then dDF = dr("iMoney")
                     Case Model.Constant.VouchType.A23_现金银行转帐单
                         ' From cKeMuCode to cKeMuCode2: a credit to the one, a debit to the other.
-                        If drv("cKeMuCode") = cKeMuCode Then dDF = drv("iMoney")
-                        If ConvertData.tostr(drv("cKeMuCode2")) = cKeMuCode Then dJF = drv("iMoney")
+                        If dr("cKeMuCode") = cKeMuCode Then dDF = dr("iMoney")
+                        If ConvertData.tostr(dr("cKeMuCode2")) = cKeMuCode Then dJF = dr("iMoney")
                 End Select
                 If dJF <> 0 Or dDF <> 0 Then
                     eb = eb + dJF - dDF
-                    dt.Rows.Add(CDate(drv("dDate")).ToString("yyyy-MM-dd"), cVouchType, dJF, dDF, eb)
+                    dt.Rows.Add(CDate(dr("dDate")).ToString("yyyy-MM-dd"), cVouchType, dJF, dDF, eb)
                 End If
             Next
 
