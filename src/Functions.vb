@@ -190,8 +190,7 @@ Friend Class Functions
             If bExport Then
                 ExportExcel.DataToExcel.toExcel(dt)
             Else
-                Dim formName As String = frm.GetType.ToString
-                Print.Preview.Begin(formName, Nothing, dt)
+                Print.Preview.Begin(frm.GetType.ToString, Nothing, dt)
             End If
         Catch ex As Exception
             Debug.myMsg(ex.Message, "提示")
